@@ -13,7 +13,7 @@ Public Class clsEmpfaengerdata
     Private Dokid As Integer
 
     Public Sub New(ByRef DsEmpfaenger As DataSet, ByVal Serienbriefnr As Integer)
-        dsempfaenger = DsEmpfaenger
+        Me.dsempfaenger = DsEmpfaenger
         Me.Serienbriefnr = Serienbriefnr
     End Sub
 

@@ -149,7 +149,7 @@ Namespace edokadb
                 mySELECTCommand.ExecuteNonQuery()
                 'update the primary key fields
                 'this field is a output-only field
-                Me.m_iSerienbriefnr = New SqlTypes.SqlInt32(CInt(mySELECTCommand.Parameters("@iserienbriefnr").Value))
+                Me.m_iSerienbriefnr = New SqlTypes.SqlInt32(CInt(CType(mySELECTCommand.Parameters("@iserienbriefnr").Value, SqlTypes.SqlInt32)))
 
                 'update at least the return code-fields
                 Me.m_iErrorCode = New SqlTypes.SqlInt32(CInt(CType(mySELECTCommand.Parameters("@iErrorCode").Value, SqlTypes.SqlInt32)))
