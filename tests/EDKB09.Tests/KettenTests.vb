@@ -37,7 +37,7 @@ Public Class KettenTests
     Public Sub Briefe_haben_Textmarken_Textfeld_und_Barcode_auf_jeder_Seite_und_die_Region()
         For Each partner As String In {"1001", "1003", "1006"}
             Dim dokid As String = k.Zeile(partner)("Dokumentid")
-            Assert.Matches("^OFFEDK000\d{13}\d$", dokid)
+            Assert.Matches("^OFFEDK000\d{13}$", dokid)
             Dim text As String = Bestand.PdfText(k.Lauf.Ordner & "daten/1/" & dokid & ".pdf")
             Assert.Contains("Herr Name" & partner, text)
             Assert.DoesNotContain("Anrede", text)

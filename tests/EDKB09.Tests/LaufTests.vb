@@ -13,7 +13,10 @@ Public Class LaufTests
         lauf.Parameter(14) = "Office2010=False"
         ' Document type 11 asks for a second document id; it has no region text.
         Bestand.Serienbrief(lauf, Bestand.Empfaenger({"1001", "Amsler", "1", "0"}, {"1003", "Christen", "1", "1"}), 11)
-        Dim distiller As Process = Process.Start("mono", String.Format("""{0}Distiller.exe"" ""{1}ps"" ""{1}pdf"" 120", AppDomain.CurrentDomain.BaseDirectory, lauf.Ordner))
+        Dim info As New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}ps"" ""{1}pdf"" 120", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Distiller.exe"), lauf.Ordner))
+        info.UseShellExecute = False
+        info.RedirectStandardOutput = True
+        Dim distiller As Process = Process.Start(info)
         Try
             lauf.Starten()
         Finally
