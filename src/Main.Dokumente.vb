@@ -1,5 +1,3 @@
-Imports Microsoft.Office.Interop.Word
-
 Partial Module Main
 
     ''' <summary>
