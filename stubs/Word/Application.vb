@@ -35,7 +35,7 @@ Namespace Microsoft.Office.Interop.Word
             End Get
         End Property
 
-        ''' <summary>Printer used by Document.PrintOut when not printing to a file (through `lp -d`).</summary>
+        ''' <summary>The printer name EDKB09 sets before printing to a file.</summary>
         Public Property ActivePrinter As String = ""
 
         Public ReadOnly Property ActiveDocument As Document

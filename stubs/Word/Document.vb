@@ -116,20 +116,9 @@ Namespace Microsoft.Office.Interop.Word
             End Try
         End Sub
 
-        ''' <summary>PrintToFile: PostScript to OutputFileName; otherwise to ActivePrinter through `lp -d`.</summary>
+        ''' <summary>Prints to a file: PostScript to OutputFileName (EDKB09 always prints with PrintToFile).</summary>
         Public Sub PrintOut(Optional OutputFileName As Object = Nothing, Optional PrintToFile As Object = Nothing)
-            If PrintToFile IsNot Nothing AndAlso CBool(PrintToFile) Then
-                If String.IsNullOrEmpty(CStr(OutputFileName)) Then Throw New ArgumentException("PrintToFile needs an OutputFileName.")
-                PostScript.Write(Me, CStr(OutputFileName))
-                Return
-            End If
-            Dim ps = Path.Combine(Path.GetTempPath(), "edkb09-word-" & Guid.NewGuid().ToString("N") & ".ps")
-            Try
-                PostScript.Write(Me, ps)
-                Run("lp", "-d", _app.ActivePrinter, ps)
-            Finally
-                File.Delete(ps)
-            End Try
+            PostScript.Write(Me, CStr(OutputFileName))
         End Sub
 
         Private Shared Sub Run(exe As String, ParamArray args() As String)
