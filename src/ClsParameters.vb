@@ -211,12 +211,12 @@ Public Class ClsParameters
     End Property
 
     ''' <summary>
-    ''' The message returned by Loadparameters is not checked here. After a failed load, properties
-    ''' read before the failing line keep their values and the rest keep their type defaults.
+    ''' A failed load throws with the message returned by Loadparameters, so no run starts on
+    ''' incomplete settings.
     ''' </summary>
     Public Sub New()
-        Loadparameters()
-
+        Dim meldung As String = Loadparameters()
+        If Not meldung Is Nothing Then Throw New Exception("parameters.cfg: " & meldung)
     End Sub
 
     ''' <summary>
@@ -280,6 +280,7 @@ Public Class ClsParameters
             Globals.oread.Close()
             Return Nothing
         Catch ex As Exception
+            If Not Globals.oread Is Nothing Then Globals.oread.Close()
             Return ex.Message
         End Try
 

@@ -5,8 +5,13 @@ Imports EDKB09.edokadb
 ''' The table classes and the recipient blob against the SQL Server stand-in, joined to their
 ''' connection the way the program joins them: through a clsConnectionProvider.
 ''' </summary>
+<Collection("Im Prozess")>
 Public Class DatenklassenTests
     Private ReadOnly lauf As New Lauf
+
+    Public Sub New()
+        Eintritt.Vorbereiten()
+    End Sub
 
     Private Function Anbieter(ByVal datenbank As String) As clsConnectionProvider
         Dim provider As New clsConnectionProvider

@@ -25,11 +25,13 @@ Public Class Kette2010
     End Function
 End Class
 
+<Collection("Im Prozess")>
 Public Class KettenTests
     Implements IClassFixture(Of Kette2010)
     Private ReadOnly k As Kette2010
 
     Public Sub New(ByVal kette As Kette2010)
+        Eintritt.Vorbereiten()
         k = kette
     End Sub
 

@@ -1,7 +1,12 @@
 ''' <summary>
 ''' The barcode encoders and the document keys, through the program's own code.
 ''' </summary>
+<Collection("Im Prozess")>
 Public Class KodierungTests
+
+    Public Sub New()
+        Eintritt.Vorbereiten()
+    End Sub
 
     <Fact>
     Public Sub Bar25I_packt_Ziffernpaare_und_fuellt_ungerade_Laengen_auf()

@@ -20,6 +20,11 @@ Public Class ParameterTests
         Assert.StartsWith("True", ausgabe)
         ' The run lock lies in the folder of the second line.
         Assert.Contains("1", File.ReadAllText(lauf.Ordner & "daten/RunStatus.txt"))
+        ' A count that is no number: no run starts, and the message says why.
+        lauf.Parameter(4) = "Anzahl_Dokumente_Kleinauftrag=viele"
+        File.WriteAllText(lauf.Ordner & "daten/RunStatus.txt", "0")
+        Assert.Contains("parameters.cfg: ", lauf.Starten())
+        Assert.Equal("0", File.ReadAllText(lauf.Ordner & "daten/RunStatus.txt"))
     End Sub
 
 End Class
