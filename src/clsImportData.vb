@@ -23,26 +23,22 @@ Public Class clsImportData
     End Sub
     Public Sub Create_Import_Data()
         Dim Row As DataRow
-        ' An error in one row is ignored and the loop goes on with the next row.
+        ' An error in one row is journaled as a warning and the loop goes on with the next row.
         For i = 0 To dsempfaenger.Tables(0).Rows.Count - 1
             Try
                 Row = dsempfaenger.Tables(0).Rows(i) 'Get Empfängerdataset
                 If Row("Status") = "4" And Row("Dokument_Gedruckt") <> "2" Then 'Ausschliesslich Empfänger Exportieren welche versendet wurden und noch nicht
-                    ' The row is marked before the export is tried, so it counts as exported even
-                    ' when partnernr is empty, no PDF exists or the write fails, and it will not
-                    ' be picked up again.
-                    Row("Dokument_Gedruckt") = "2"
+                    ' Write_Import_Files marks the row with "2" once it is in the import file.
                     If Row("partnernr") <> "" Then
                         Write_Import_Files(Row) 'Hhier werden die Logihen eingepflegt (Erkennung Datei produzieren , PDF und ect!)
                     End If
 
                 End If
             Catch ex As Exception
-
+                BMS_Log(2, "EDKB09: Serienbrief " & Serienbriefnr.ToString & ": Export EDKB08: " & ex.Message, Enum_BMS_Typen.Warnung)
             End Try
         Next
         ' The import file and the marked recipients are saved only if at least one row was added.
-        ' Otherwise the "2" marks stay in memory only.
         If hasdata = True Then
             'Daten Wurden erkannt und geschrieben, darf er gepsichert werden. 
             importdata.WriteXml(Params.Pfad_EDKB08 + "SBImport_" + Format(Now, "yyyyMMddHHmmss") + ".ind")
@@ -64,15 +60,15 @@ Public Class clsImportData
             dokumenttyp.cpMainConnectionProvider = conn_edoka
             dokumenttyp.iDokumenttypnr = sb.iDokumenttypnr.Value
             dokumenttyp.SelectOne()
-            ' Document types that are native only are not exported. Any error while reading the
-            ' type also skips the row without a message.
+            ' Document types that are native only are not exported. An error while reading the
+            ' type is passed on, and the row is left unmarked.
             If dokumenttyp.bNurnative.Value = True Then
                 dokumenttyp.Dispose()
                 Exit Sub
             End If
             dokumenttyp.Dispose()
         Catch ex As Exception
-            Exit Sub
+            Throw
         End Try
 
         ' Example: with Serienbriefnr 123 and Dokumentid "X", the path is Pfad_Serienbrief_Daten +
@@ -123,6 +119,7 @@ Public Class clsImportData
             frow.Item("DOKUMENTWERT2") = "Serienbriefnr;" + Serienbriefnr.ToString
             importdata.Tables(0).Rows.Add(frow)
             hasdata = True
+            dv("Dokument_Gedruckt") = "2"
         End If
 
     End Sub
@@ -141,7 +138,8 @@ Public Class clsImportData
             conn_journale.CloseConnection(True)
             BlPhysicheablage.Dispose()
         Catch ex As Exception
-
+            conn_journale.CloseConnection(True)
+            Throw
         End Try
 
     End Sub
@@ -208,6 +206,8 @@ Public Class clsImportData
                 End If
 
             Catch ex As Exception
+                binfile.Close()
+                ce.Close()
                 Return False
             End Try
 

@@ -2,8 +2,8 @@ Imports System.IO
 
 ''' <summary>
 ''' One run of EDKB09.exe with Office2010 True on a seeded mailing: four released recipients
-''' (1003 a BL customer), one confirmed (1004, BL, its PDF on disk), one still in work (1005);
-''' two letters a print job.
+''' (1003 a BL customer), two confirmed (1004, BL, its PDF on disk; 1007 without PDF), one still in
+''' work (1005); two letters a print job.
 ''' </summary>
 Public Class Kette2010
     Public ReadOnly Lauf As New Lauf
@@ -13,7 +13,8 @@ Public Class Kette2010
     Public Sub New()
         Lauf.Parameter(5) = "Anzahl_Dokumente_Druckjob=2"
         Bestand.Serienbrief(Lauf, Bestand.Empfaenger({"1001", "Amsler", "1", "0"}, {"1002", "Baumann", "1", "0"}, {"1003", "Christen", "1", "1"},
-                                                     {"1004", "Dubach", "4", "1", "OFFEDK0002026000000050"}, {"1005", "Egli", "0", "0"}, {"1006", "Frei", "1", "0"}))
+                                                     {"1004", "Dubach", "4", "1", "OFFEDK0002026000000050"}, {"1005", "Egli", "0", "0"}, {"1006", "Frei", "1", "0"},
+                                                     {"1007", "Gerber", "4", "0", "OFFEDK0002026000000051"}))
         Directory.CreateDirectory(Lauf.Ordner & "daten/1")
         File.WriteAllText(Lauf.Ordner & "daten/1/OFFEDK0002026000000050.pdf", "%PDF-1.4")
         Ausgabe = Lauf.Starten()
@@ -90,6 +91,9 @@ Public Class KettenTests
         Assert.Equal(1004, CInt(ablage.Rows.Cast(Of DataRow).Single()("partnernr")))
         Assert.Equal("TG0815", ablage.Rows(0)("TGNumer_Ersteller"))
         Assert.Equal("2", k.Zeile("1004")("Dokument_Gedruckt"))
+        ' Without its PDF nothing was exported: the letter stays due for export.
+        Assert.DoesNotContain("OFFEDK0002026000000051", inhalt)
+        Assert.Equal("0", k.Zeile("1007")("Dokument_Gedruckt"))
     End Sub
 
     <Fact>
@@ -97,7 +101,7 @@ Public Class KettenTests
         Dim sb As DataRow = k.Lauf.Tabelle("edoka", "select * from edex_sb_serienbrief where serienbriefnr = @p0", 1).Rows(0)
         Assert.Equal(2, CInt(sb("status")))
         Assert.Equal(4, CInt(sb("erstellt")))
-        Assert.Equal(1, CInt(sb("bestaetigt")))
+        Assert.Equal(2, CInt(sb("bestaetigt")))
         Assert.Equal(1, CInt(sb("inbearbeitung")))
         Assert.Equal(0, CInt(sb("ausgeloest")))
         Assert.Equal(0, CInt(sb("fehlerhaft")))
