@@ -280,14 +280,14 @@ Partial Module Main
                 ' Between 06:00 and 20:59, a mailing with more recipients than
                 ' Anzahl_Dokumente_Kleinauftrag is skipped, with no change to its status. Outside
                 ' those hours every mailing is processed. If reading the recipients fails, the
-                ' check is skipped and processing goes on.
+                ' mailing ends here with that error.
                 If Hour(Now) > 5 And Hour(Now) < 21 Then
                     If dsempfaenger.Tables(0).Rows.Count > params.Anzahl_Dokumente_Kleinauftrag Then
                         Exit Sub
                     End If
                 End If
             Catch
-
+                Throw
             End Try
             BMS_Log(2, "EDKB09: Daten aufbereiten Start: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
             ' Order matters: the recipient data is prepared and the template file is written

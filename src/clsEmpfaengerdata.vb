@@ -26,12 +26,12 @@ Public Class clsEmpfaengerdata
     End Function
 
     Public Sub save()
-        save_empfaenger()
+        If save_empfaenger() = False Then Throw New Exception("Serienbrief: " & Serienbriefnr.ToString & ": Empfängerdaten konnten nicht gespeichert werden")
     End Sub
 
     ''' <summary>
     ''' Stores the recipient DataSet as XML bytes in edex_sb_empfaenger, one row per Serienbriefnr.
-    ''' Returns False instead of throwing.
+    ''' Returns False instead of throwing; save throws on False.
     ''' </summary>
     Private Function save_empfaenger() As Boolean
 
@@ -82,6 +82,8 @@ Public Class clsEmpfaengerdata
                     sdaCustomers.Update(ds, "empf")
                 End If
             Catch myException
+                myStream.Close()
+                scoconn.Close()
                 Return False
             End Try
             myStream = Nothing
@@ -179,7 +181,7 @@ Public Class clsEmpfaengerdata
                 For Each myrow In selview
                     dt.ImportRow(myrow.Row)
                     i = i + 1
-                    If i > Params.Anzahl_Dokumente_Auftrag Then Exit For
+                    If i >= Params.Anzahl_Dokumente_Auftrag Then Exit For
                 Next
 
                 ' Field 33 must always have a column in the output, so it is added to UsedFelder
@@ -366,9 +368,11 @@ Public Class clsEmpfaengerdata
 
             comcrea = New SqlClient.SqlCommand(sqlc, scoconn)
 
-            comcrea.ExecuteNonQuery()
-
-            scoconn.Close()
+            Try
+                comcrea.ExecuteNonQuery()
+            Finally
+                scoconn.Close()
+            End Try
 
         Catch ex As Exception
             Throw New Exception("Serienbrief: " & Serienbriefnr.ToString & ": Temp. Tabelle konnte nicht erstellt werden:" & ex.Message)
@@ -396,8 +400,11 @@ Public Class clsEmpfaengerdata
         cb = New SqlClient.SqlCommandBuilder(sdaCustomers)
         scoconn.ConnectionString = sConnectionString_edoka
         scoconn.Open()
-        sdaCustomers.Update(dta)
-        scoconn.Close()
+        Try
+            sdaCustomers.Update(dta)
+        Finally
+            scoconn.Close()
+        End Try
 
 
     End Sub
@@ -465,8 +472,8 @@ Public Class clsEmpfaengerdata
                 End If
 
             Catch myException
-
-
+                scoconn.Close()
+                Throw
             End Try
             cb = Nothing
             ds = Nothing

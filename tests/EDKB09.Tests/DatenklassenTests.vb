@@ -136,6 +136,10 @@ Public Class DatenklassenTests
         Assert.Equal("4711", geladen.Tables(0).Rows(0)("Partnernr"))
         Assert.Equal("2", geladen.Tables(0).Rows(0)("Status"))
         Assert.Equal("Name", geladen.Tables("UsedFelder").Rows(0)("Beginntextmarke"))
+        ' No server on port 1: saving and loading fail, and say so.
+        Globals.sConnectionString_edoka = "Data Source=127.0.0.1,1;User ID=t;Password=t;Connect Timeout=2"
+        Assert.Contains("nicht gespeichert", Assert.Throws(Of Exception)(Sub() speicher.save()).Message)
+        Assert.Contains("nicht aus der DB gelesen", Assert.Throws(Of Exception)(Sub() leser.Get_Empfaenger()).Message)
     End Sub
 
 End Class
