@@ -293,7 +293,7 @@ Partial Module Main
             ' Order matters: the recipient data is prepared and the template file is written
             ' before documents are generated. The print jobs then need the generated collections.
             vorlagendaten = Empfaengerdaten.Vorlagendaten_aufbreiten()
-            Vorlage_Auslesen(serienbriefnr)
+            If Vorlage_Auslesen(serienbriefnr) = False Then Throw New Exception("Serienbrief: " & serienbriefnr.ToString & ": Vorlage konnte nicht geschrieben werden")
             BMS_Log(2, "EDKB09: Daten aufbereiten Ende: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
 
             BMS_Log(2, "EDKB09: Dokumente generieren Start: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
@@ -306,8 +306,13 @@ Partial Module Main
                 BMS_Log(2, "EDKB09: Druckjob aufbereiten Ende: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
             Catch ex As Exception
                 ' A failed print job is only logged as a warning. Import data, counters and saving
-                ' still run, and recipients not yet updated keep their status.
+                ' still run, and recipients not yet updated keep their status. The rows of the job
+                ' in work, which was not stored, are released again.
                 BMS_Log(2, "EDKB09: Druckjobgenerierung: " & serienbriefnr.ToString & ": " & ex.Message, Enum_BMS_Typen.Warnung)
+                For Each row As DataRow In dsempfaenger.Tables(0).Select("Status='2' and DRUCKJOBID='" & druckjobid & "'")
+                    row("Status") = 1
+                    row("DRUCKJOBID") = ""
+                Next
             End Try
 
             BMS_Log(2, "EDKB09: Daten für EDKB08 aufbereiten Start: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
@@ -475,13 +480,14 @@ Partial Module Main
                     ' The file name uses the extension just read and replaces the earlier value of
                     ' VorlageDatei.
                     VorlageDatei = params.Pfad_Serienbrief_Daten & serienbriefnr.ToString & "_Vorlage" & FileExtension
-                    Dim fs As New FileStream(VorlageDatei, FileMode.OpenOrCreate, FileAccess.Write)
+                    Dim fs As New FileStream(VorlageDatei, FileMode.Create, FileAccess.Write)
                     fs.Write(b1, 0, N)
                     fs.Close()
                     fs = Nothing
                 End If
             Catch ex As Exception
                 'Meldung
+                conn.Close()
                 Return False
             End Try
             cb = Nothing
@@ -635,10 +641,9 @@ Partial Module Main
             Next
         Next
 
-        ' Job numbers count down from this start value. Example: 250 documents at 100 per job
-        ' gives 250/100+1 = 3.5; CInt rounds half to even, giving 4; minus 1 gives 3, so the jobs
-        ' become 3, 2 and 1. With no documents the number is 0.
-        Druckjobnr = CInt((GenerierteDokumente.Count / params.Anzahl_Dokumente_Druckjob) + 1)
+        ' Job numbers count down from this start value, the number of jobs. Example: 150 documents
+        ' at 100 per job give 2, so the jobs become 2 and 1. With no documents the number is 0.
+        Druckjobnr = CInt(Math.Ceiling(GenerierteDokumente.Count / params.Anzahl_Dokumente_Druckjob) + 1)
         Druckjobnr = Druckjobnr - 1
         druckjobid = Druckjobnr.ToString & "_" & Format(Now, "yyyyMMddHHmmss")
 
@@ -715,7 +720,7 @@ Partial Module Main
         ' job numbers are the same.
         Threading.Thread.Sleep(1000)
         AnzahlPrintJobs = 0
-        Druckjobnr = CInt((GenerierteBLDokumente.Count / params.Anzahl_Dokumente_Druckjob) + 1)
+        Druckjobnr = CInt(Math.Ceiling(GenerierteBLDokumente.Count / params.Anzahl_Dokumente_Druckjob) + 1)
         Druckjobnr = Druckjobnr - 1
         druckjobid = Druckjobnr.ToString & "_" & Format(Now, "yyyyMMddHHmmss")
 
@@ -857,7 +862,9 @@ Partial Module Main
                 ds.Tables(0).Rows.Add(dr)
                 cmd.Update(ds, "sbprintjob")
             Catch ex As Exception
-                Return False
+                fs.Close()
+                conn.Close()
+                Throw
             End Try
             fs = Nothing
             cb = Nothing
@@ -867,7 +874,7 @@ Partial Module Main
             conn = Nothing
             Return True
         Catch ex As Exception
-            Return False
+            Throw
         End Try
 
     End Function

@@ -3,7 +3,7 @@ Imports System.IO
 ''' <summary>
 ''' One run of EDKB09.exe with Office2010 True on a seeded mailing: four released recipients
 ''' (1003 a BL customer), two confirmed (1004, BL, its PDF on disk; 1007 without PDF), one still in
-''' work (1005); two letters a print job.
+''' work (1005); two letters a print job. A longer template file of an earlier run lies there.
 ''' </summary>
 Public Class Kette2010
     Public ReadOnly Lauf As New Lauf
@@ -17,6 +17,7 @@ Public Class Kette2010
                                                      {"1007", "Gerber", "4", "0", "OFFEDK0002026000000051"}))
         Directory.CreateDirectory(Lauf.Ordner & "daten/1")
         File.WriteAllText(Lauf.Ordner & "daten/1/OFFEDK0002026000000050.pdf", "%PDF-1.4")
+        File.WriteAllText(Lauf.Ordner & "daten/1_Vorlage.doc", Bestand.Vorlage & New String("x"c, 500))
         Ausgabe = Lauf.Starten()
         Empfaenger = Bestand.Gespeichert(Lauf)
     End Sub
@@ -53,6 +54,8 @@ Public Class KettenTests
         Next
         ' Still in work: no letter.
         Assert.Equal("", k.Zeile("1005")("Dokumentid"))
+        ' The template file holds the stored template alone.
+        Assert.Equal(Bestand.Vorlage, File.ReadAllText(k.Lauf.Ordner & "daten/1_Vorlage.doc"))
     End Sub
 
     <Fact>

@@ -1,8 +1,8 @@
 Imports System.IO
 
 ''' <summary>
-''' Runs of EDKB09.exe on their own: printing PostScript for the Distiller, a missing PDF, the run
-''' lock and the daytime hold of large mailings.
+''' Runs of EDKB09.exe on their own: printing PostScript for the Distiller, a missing PDF, a print
+''' job that can't be stored, the run lock and the daytime hold of large mailings.
 ''' </summary>
 Public Class LaufTests
 
@@ -51,6 +51,23 @@ Public Class LaufTests
         Assert.Equal("", zeile("DRUCKJOBID"))
         Assert.Equal(0, CInt(lauf.Sql("edoka", "select count(*) from edex_sb_druckjob")))
         Assert.Equal(1, CInt(lauf.Sql("edoka", "select fehlerhaft from edex_sb_serienbrief")))
+    End Sub
+
+    <Fact>
+    Public Sub Nicht_gespeicherter_Druckjob_gibt_die_Empfaenger_frei_und_Ladefehler_werden_gemeldet()
+        Dim lauf As New Lauf
+        Bestand.Serienbrief(lauf, Bestand.Empfaenger({"1001", "Amsler", "1", "0"}))
+        ' Without its table the print job can't be stored.
+        lauf.Sql("edoka", "drop table edex_sb_druckjob")
+        ' Mailing 2 has a recipients blob that is not XML.
+        lauf.Sql("edoka", "insert into edex_sb_serienbrief (bezeichnung, status, aktiv, dokumenttypnr) values (@p0, @p1, @p2, @p3)", "Defekt", 1, True, 10)
+        lauf.Sql("edoka", "insert into edex_sb_empfaenger (serienbriefnr, empfaenger) values (@p0, @p1)", 2, Bestand.MitEndbyte({60, 69}))
+        Dim ausgabe As String = lauf.Starten()
+        Dim zeile As DataRow = Bestand.Gespeichert(lauf).Rows(0)
+        Assert.Equal("1", zeile("Status"))
+        Assert.Equal("", zeile("DRUCKJOBID"))
+        Assert.Contains("Serienbrief: 2: Empf", ausgabe)
+        Assert.Contains("nicht aus der DB gelesen werden", ausgabe)
     End Sub
 
     <Fact>
