@@ -420,10 +420,6 @@ Namespace edokadb
 
                 cmdToExecute.Parameters.Add(New SqlParameter("@iErrorCode", SqlDbType.Int, 4, ParameterDirection.Output, True, 10, 0, "", DataRowVersion.Proposed, m_iErrorCode))
 
-                Try
-                    MyBase.m_scoMainConnection.Open()
-                Catch
-                End Try
                 If (MyBase.m_bMainConnectionIsCreatedLocal = True) Then
                     MyBase.m_scoMainConnection.Open()
                 Else
@@ -448,10 +444,6 @@ Namespace edokadb
                 If (MyBase.m_bMainConnectionIsCreatedLocal = True) Then
                     MyBase.m_scoMainConnection.Close()
                 End If
-                Try
-                    MyBase.m_scoMainConnection.Close()
-                Catch
-                End Try
                 cmdToExecute.Dispose()
             End Try
         End Function

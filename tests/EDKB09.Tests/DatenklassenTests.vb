@@ -31,7 +31,16 @@ Public Class DatenklassenTests
         neu.Insert()
         neu.iBcfont_groesse = 14
         neu.Update()
+        ' The provider's connection is left to its owner.
+        Assert.Equal(ConnectionState.Open, provider.scoDBConnection.State)
         provider.CloseConnection(True)
+        ' Without a provider the class opens and closes a connection of its own.
+        Globals.sConnectionString_edoka = lauf.Verbindung("edoka")
+        Dim eigene As New clsApplikation
+        eigene.iApplikationsnr = 1
+        eigene.sBarcode_font = "Code25"
+        eigene.iBcfont_groesse = 14
+        eigene.Update()
         Dim gelesen As New clsApplikation
         gelesen.cpMainConnectionProvider = provider
         gelesen.iApplikationsnr = 1
