@@ -52,7 +52,7 @@ Partial Module Main
                     writelogfile("EDKB09: Serienbrief " & serienbriefnr.ToString & ": Dokument " & dokid & " generiert")
                 End If
             Catch ex As Exception
-                BMS_Log(2, "EDKB09: Serienbrief " & serienbriefnr.ToString & ": Dokument " & dokid & ": " & ex.Message, Enum_BMS_Typen.Warnung)
+                BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: Serienbrief " & serienbriefnr.ToString & ": Dokument " & dokid & ": " & ex.Message, Enum_BMS_Typen.Warnung)
             End Try
         Next
     End Sub

@@ -206,7 +206,7 @@ Partial Module Main
         End If
         Console.WriteLine(params.Office2010)
         Try
-            BMS_Log(1, "", Enum_BMS_Typen.Information)
+            BMS_Log(BMS_Fnkt.BMSStart, "", Enum_BMS_Typen.Information)
             'applikationsdaten
             applikationsdaten.cpMainConnectionProvider = conn_edoka
             applikationsdaten.iApplikationsnr = New SqlInt32(1)
@@ -221,7 +221,7 @@ Partial Module Main
                     serienbriefnr = ds.Rows(i)(0)
                     Console.WriteLine("Serienbriefnr:" & serienbriefnr.ToString)
                     MailText &= vbCrLf & serienbriefnr.ToString
-                    BMS_Log(2, "EDKB09: Start Serienbrief " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
+                    BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: Start Serienbrief " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
 
                     generieren()
 
@@ -233,20 +233,20 @@ Partial Module Main
                         GenerierteBLDokumente.Remove(1)
                     End While
 
-                    BMS_Log(2, "EDKB09: Ende Serienbrief " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
+                    BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: Ende Serienbrief " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
                 Catch ex As Exception
-                    BMS_Log(2, "EDKB09: " & ex.Message, Enum_BMS_Typen.Fehler)
+                    BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: " & ex.Message, Enum_BMS_Typen.Fehler)
                 Finally
                     Try
                         ' The connection is closed after every mailing, also a failed one.
                         conn_edoka.CloseConnection(True)
                     Catch ex As Exception
-                        BMS_Log(2, "EDKB09: " & ex.Message, Enum_BMS_Typen.Fehler)
+                        BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: " & ex.Message, Enum_BMS_Typen.Fehler)
                     End Try
                 End Try
             Next
         Catch ex As Exception
-            BMS_Log(2, "EDKB09: " & ex.Message, Enum_BMS_Typen.Fehler)
+            BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: " & ex.Message, Enum_BMS_Typen.Fehler)
         Finally
             Try
                 ' objword is created when the module loads, so Word is quit here even when no
@@ -255,7 +255,7 @@ Partial Module Main
                 objword = Nothing
             Catch
             End Try
-            BMS_Log(3, "", Enum_BMS_Typen.Information)
+            BMS_Log(BMS_Fnkt.BMSStop, "", Enum_BMS_Typen.Information)
             ' The summary always goes out as message 0, also after an error in the loop; errors
             ' appear only in the BMS log.
             Sendmail(params.MailEmpfanger, 0, 0)
@@ -289,37 +289,37 @@ Partial Module Main
             Catch
                 Throw
             End Try
-            BMS_Log(2, "EDKB09: Daten aufbereiten Start: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
+            BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: Daten aufbereiten Start: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
             ' Order matters: the recipient data is prepared and the template file is written
             ' before documents are generated. The print jobs then need the generated collections.
             vorlagendaten = Empfaengerdaten.Vorlagendaten_aufbreiten()
             If Vorlage_Auslesen(serienbriefnr) = False Then Throw New Exception("Serienbrief: " & serienbriefnr.ToString & ": Vorlage konnte nicht geschrieben werden")
-            BMS_Log(2, "EDKB09: Daten aufbereiten Ende: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
+            BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: Daten aufbereiten Ende: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
 
-            BMS_Log(2, "EDKB09: Dokumente generieren Start: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
+            BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: Dokumente generieren Start: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
             Dokumente_Generieren()
-            BMS_Log(2, "EDKB09: Dokumente generieren Ende: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
+            BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: Dokumente generieren Ende: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
 
             Try
-                BMS_Log(2, "EDKB09: Druckjob aufbereiten Start: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
+                BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: Druckjob aufbereiten Start: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
                 Create_Printjob()
-                BMS_Log(2, "EDKB09: Druckjob aufbereiten Ende: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
+                BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: Druckjob aufbereiten Ende: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
             Catch ex As Exception
                 ' A failed print job is only logged as a warning. Import data, counters and saving
                 ' still run, and recipients not yet updated keep their status. The rows of the job
                 ' in work, which was not stored, are released again.
-                BMS_Log(2, "EDKB09: Druckjobgenerierung: " & serienbriefnr.ToString & ": " & ex.Message, Enum_BMS_Typen.Warnung)
+                BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: Druckjobgenerierung: " & serienbriefnr.ToString & ": " & ex.Message, Enum_BMS_Typen.Warnung)
                 For Each row As DataRow In dsempfaenger.Tables(0).Select("Status='2' and DRUCKJOBID='" & druckjobid & "'")
                     row("Status") = 1
                     row("DRUCKJOBID") = ""
                 Next
             End Try
 
-            BMS_Log(2, "EDKB09: Daten für EDKB08 aufbereiten Start: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
+            BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: Daten für EDKB08 aufbereiten Start: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
             Dim dataimport As New clsImportData(dsempfaenger, serienbriefnr, serienbrief)
             dataimport.Create_Import_Data()
             dataimport = Nothing
-            BMS_Log(2, "EDKB09: Daten für EDKB08 aufbereiten Ende: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
+            BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: Daten für EDKB08 aufbereiten Ende: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
 
             'Anzahl Datensätze im Kopfsatz aktualisieren()
             If savestatus = 1 Then
@@ -351,7 +351,7 @@ Partial Module Main
 
         Catch ex As Exception
             Try
-                BMS_Log(2, "EDKB09: " & ex.Message, Enum_BMS_Typen.Fehler)
+                BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: " & ex.Message, Enum_BMS_Typen.Fehler)
             Catch ex2 As Exception
 
             End Try
@@ -463,7 +463,7 @@ Partial Module Main
                 ' True.
                 If ds.Tables(0).Rows.Count = 0 Then
                     'keine Auslösung möglich, weil Empfänger noch nicht generiert sind
-                    BMS_Log(2, "EDKB09: Vorlage kann nicht geladen werden: " & serienbriefnr.ToString, Enum_BMS_Typen.Warnung)
+                    BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: Vorlage kann nicht geladen werden: " & serienbriefnr.ToString, Enum_BMS_Typen.Warnung)
                 Else
                     Dim Dr As DataRow = ds.Tables(0).Rows(0)
 
@@ -607,8 +607,8 @@ Partial Module Main
             Directory.CreateDirectory(druckjobdir)
         End If
 
-        BMS_Log(2, "EDKB09: Druckjob : " & serienbriefnr.ToString & ": Anz. Dokumente: " & GenerierteDokumente.Count.ToString, Enum_BMS_Typen.Information)
-        BMS_Log(2, "EDKB09: Druckjob : " & serienbriefnr.ToString & ": Anz. BL-Dokumente: " & GenerierteBLDokumente.Count.ToString, Enum_BMS_Typen.Information)
+        BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: Druckjob : " & serienbriefnr.ToString & ": Anz. Dokumente: " & GenerierteDokumente.Count.ToString, Enum_BMS_Typen.Information)
+        BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: Druckjob : " & serienbriefnr.ToString & ": Anz. BL-Dokumente: " & GenerierteBLDokumente.Count.ToString, Enum_BMS_Typen.Information)
 
         MailText &= " Dok: " & GenerierteDokumente.Count.ToString & " / BL: " & GenerierteBLDokumente.Count.ToString
 

@@ -434,7 +434,7 @@ Public Class clsEmpfaengerdata
             Try
                 System.IO.File.Delete(fname)
             Catch myException
-                BMS_Log(2, "EDKB09: EDKB09: Load_Empfaenger :" & Serienbriefnr.ToString & myException.Message, Enum_BMS_Typen.Information)
+                BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: EDKB09: Load_Empfaenger :" & Serienbriefnr.ToString & myException.Message, Enum_BMS_Typen.Information)
             End Try
         End If
 

@@ -35,7 +35,7 @@ Public Class clsImportData
 
                 End If
             Catch ex As Exception
-                BMS_Log(2, "EDKB09: Serienbrief " & Serienbriefnr.ToString & ": Export EDKB08: " & ex.Message, Enum_BMS_Typen.Warnung)
+                BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: Serienbrief " & Serienbriefnr.ToString & ": Export EDKB08: " & ex.Message, Enum_BMS_Typen.Warnung)
             End Try
         Next
         ' The import file and the marked recipients are saved only if at least one row was added.
