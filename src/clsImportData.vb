@@ -230,12 +230,12 @@ Public Class clsLog
     Private m_journalid As Long
     Private m_applikationid As Long
 
-    Private clsapplikation As edokadb.clsJounralApplikation
+    Private clsapplikation As edokadb.clsJournalApplikation
     Private clsjournal As edokadb.clsJournal
     Private clsjournaleintrag As edokadb.clsJournaleintrag
 
     Public Sub New()
-        clsapplikation = New edokadb.clsJounralApplikation
+        clsapplikation = New edokadb.clsJournalApplikation
         clsjournal = New edokadb.clsJournal
         clsjournaleintrag = New edokadb.clsJournaleintrag
     End Sub

@@ -4,7 +4,7 @@ Namespace edokadb
 ''' <summary>
 '''  Class for table [dbo].[applikation]
 ''' </summary>
-Public Class clsJounralApplikation
+Public Class clsJournalApplikation
 	Inherits clsDBInteractionBase
 
 #Region " Private Member Variables "
@@ -52,7 +52,7 @@ Public Class clsJounralApplikation
 			Return toReturn
 
 		Catch ex As Exception
-			Throw New Exception("clsJounralApplikation::SelectOne::Error occured.", ex)
+			Throw New Exception("clsJournalApplikation::SelectOne::Error occured.", ex)
 		Finally
 			If Me.m_bMainConnectionIsCreatedLocal Then
 				Me.m_scoMainConnection.Close()
