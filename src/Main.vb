@@ -274,21 +274,17 @@ Partial Module Main
             Dim Empfaengerdaten As New clsEmpfaengerdata(dsempfaenger, serienbriefnr)
 
             'Prüfung zu gross???
-            Try
-                'Anzahl definieren, grössere Daten immer mit schreiben
-                Empfaengerdaten.Get_Empfaenger()
-                ' Between 06:00 and 20:59, a mailing with more recipients than
-                ' Anzahl_Dokumente_Kleinauftrag is skipped, with no change to its status. Outside
-                ' those hours every mailing is processed. If reading the recipients fails, the
-                ' mailing ends here with that error.
-                If Hour(Now) > 5 And Hour(Now) < 21 Then
-                    If dsempfaenger.Tables(0).Rows.Count > params.Anzahl_Dokumente_Kleinauftrag Then
-                        Exit Sub
-                    End If
+            'Anzahl definieren, grössere Daten immer mit schreiben
+            Empfaengerdaten.Get_Empfaenger()
+            ' Between 06:00 and 20:59, a mailing with more recipients than
+            ' Anzahl_Dokumente_Kleinauftrag is skipped, with no change to its status. Outside
+            ' those hours every mailing is processed. If reading the recipients fails, the
+            ' mailing ends here with that error.
+            If Hour(Now) > 5 And Hour(Now) < 21 Then
+                If dsempfaenger.Tables(0).Rows.Count > params.Anzahl_Dokumente_Kleinauftrag Then
+                    Exit Sub
                 End If
-            Catch
-                Throw
-            End Try
+            End If
             BMS_Log(BMS_Fnkt.BMSMessage, "EDKB09: Daten aufbereiten Start: SB " & serienbriefnr.ToString, Enum_BMS_Typen.Information)
             ' Order matters: the recipient data is prepared and the template file is written
             ' before documents are generated. The print jobs then need the generated collections.
@@ -643,8 +639,7 @@ Partial Module Main
 
         ' Job numbers count down from this start value, the number of jobs. Example: 150 documents
         ' at 100 per job give 2, so the jobs become 2 and 1. With no documents the number is 0.
-        Druckjobnr = CInt(Math.Ceiling(GenerierteDokumente.Count / params.Anzahl_Dokumente_Druckjob) + 1)
-        Druckjobnr = Druckjobnr - 1
+        Druckjobnr = CInt(Math.Ceiling(GenerierteDokumente.Count / params.Anzahl_Dokumente_Druckjob))
         druckjobid = Druckjobnr.ToString & "_" & Format(Now, "yyyyMMddHHmmss")
 
         druckjobname = druckjobdir & "DF_" & Druckjobnr.ToString & "_" & Format(Now, "yyyyMMddHHmmss") & ".pdf"
@@ -720,8 +715,7 @@ Partial Module Main
         ' job numbers are the same.
         Threading.Thread.Sleep(1000)
         AnzahlPrintJobs = 0
-        Druckjobnr = CInt(Math.Ceiling(GenerierteBLDokumente.Count / params.Anzahl_Dokumente_Druckjob) + 1)
-        Druckjobnr = Druckjobnr - 1
+        Druckjobnr = CInt(Math.Ceiling(GenerierteBLDokumente.Count / params.Anzahl_Dokumente_Druckjob))
         druckjobid = Druckjobnr.ToString & "_" & Format(Now, "yyyyMMddHHmmss")
 
         druckjobname = druckjobdir & "DF_" & Druckjobnr.ToString & "_" & Format(Now, "yyyyMMddHHmmss") & ".pdf"
@@ -834,48 +828,43 @@ Partial Module Main
         outputDocument.Save(druckjobname)
         outputDocument.Close()
 
+        Dim conn As New SqlClient.SqlConnection
+        Dim cmd As New SqlClient.SqlDataAdapter("select * from edex_sb_druckjob where serienbriefnr=@serienbriefnr", conn)
+        cmd.SelectCommand.Parameters.AddWithValue("@serienbriefnr", serienbriefnr)
+        Dim cb As New SqlClient.SqlCommandBuilder(cmd)
+        Dim ds As New DataSet
+        Dim fs As New FileStream(Filename, FileMode.Open, FileAccess.Read)
+        Dim b1(fs.Length) As Byte
         Try
-            Dim filen As String = Filename
-            Dim conn As New SqlClient.SqlConnection
-            Dim cmd As New SqlClient.SqlDataAdapter("select * from edex_sb_druckjob where serienbriefnr=@serienbriefnr", conn)
-            cmd.SelectCommand.Parameters.AddWithValue("@serienbriefnr", serienbriefnr)
-            Dim cb As New SqlClient.SqlCommandBuilder(cmd)
-            Dim ds As New DataSet
-            Dim fs As New FileStream(filen, FileMode.Open, FileAccess.Read)
-            Dim b1(fs.Length) As Byte
-            Try
-                fs.Read(b1, 0, fs.Length)
-                fs.Close()
-                conn.ConnectionString = sConnectionString_edoka
-                conn.Open()
-                cmd.Fill(ds, "sbprintjob")
-                'Datensatz hinzufügen
-                Dim dr As DataRow = ds.Tables(0).NewRow()
-                dr(1) = serienbriefnr
-                dr(2) = 0
-                dr(3) = Now
-                dr(4) = Now
-                dr(5) = 9999
-                dr(6) = b1
-                dr(7) = druckjobid
-                dr(8) = 1
-                ds.Tables(0).Rows.Add(dr)
-                cmd.Update(ds, "sbprintjob")
-            Catch ex As Exception
-                fs.Close()
-                conn.Close()
-                Throw
-            End Try
-            fs = Nothing
-            cb = Nothing
-            ds = Nothing
-            cmd = Nothing
-            conn.Close()
-            conn = Nothing
-            Return True
+            fs.Read(b1, 0, fs.Length)
+            fs.Close()
+            conn.ConnectionString = sConnectionString_edoka
+            conn.Open()
+            cmd.Fill(ds, "sbprintjob")
+            'Datensatz hinzufügen
+            Dim dr As DataRow = ds.Tables(0).NewRow()
+            dr(1) = serienbriefnr
+            dr(2) = 0
+            dr(3) = Now
+            dr(4) = Now
+            dr(5) = 9999
+            dr(6) = b1
+            dr(7) = druckjobid
+            dr(8) = 1
+            ds.Tables(0).Rows.Add(dr)
+            cmd.Update(ds, "sbprintjob")
         Catch ex As Exception
+            fs.Close()
+            conn.Close()
             Throw
         End Try
+        fs = Nothing
+        cb = Nothing
+        ds = Nothing
+        cmd = Nothing
+        conn.Close()
+        conn = Nothing
+        Return True
 
     End Function
     ''' <summary>

@@ -55,21 +55,17 @@ Public Class clsImportData
         'Pfad zur Serienbreif welche Kopiert werden muss 'languagenr
         Dim path_serienbrief As String
         Dim path_to_copy As String
-        Try
-            Dim dokumenttyp As New clsDokumenttyp
-            dokumenttyp.cpMainConnectionProvider = conn_edoka
-            dokumenttyp.iDokumenttypnr = sb.iDokumenttypnr.Value
-            dokumenttyp.SelectOne()
-            ' Document types that are native only are not exported. An error while reading the
-            ' type is passed on, and the row is left unmarked.
-            If dokumenttyp.bNurnative.Value = True Then
-                dokumenttyp.Dispose()
-                Exit Sub
-            End If
+        Dim dokumenttyp As New clsDokumenttyp
+        dokumenttyp.cpMainConnectionProvider = conn_edoka
+        dokumenttyp.iDokumenttypnr = sb.iDokumenttypnr.Value
+        dokumenttyp.SelectOne()
+        ' Document types that are native only are not exported. An error while reading the
+        ' type is passed on, and the row is left unmarked.
+        If dokumenttyp.bNurnative.Value = True Then
             dokumenttyp.Dispose()
-        Catch ex As Exception
-            Throw
-        End Try
+            Exit Sub
+        End If
+        dokumenttyp.Dispose()
 
         ' Example: with Serienbriefnr 123 and Dokumentid "X", the path is Pfad_Serienbrief_Daten +
         ' "123\X.pdf".
