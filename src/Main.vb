@@ -446,15 +446,15 @@ Partial Module Main
             FileExtension = ""
             Dim VorlageDatei As String = params.Pfad_Serienbrief_Daten & serienbriefnr.ToString & "_vorlage.doc"
             Dim conn As New SqlClient.SqlConnection
-            Dim cmd As New SqlClient.SqlDataAdapter("select * from edex_sb_vorlage where serienbriefnr=@serienbriefnr", conn)
-            cmd.SelectCommand.Parameters.AddWithValue("@serienbriefnr", serienbriefnr)
-            Dim cb As New SqlClient.SqlCommandBuilder(cmd)
+            Dim da As New SqlClient.SqlDataAdapter("select * from edex_sb_vorlage where serienbriefnr=@serienbriefnr", conn)
+            da.SelectCommand.Parameters.AddWithValue("@serienbriefnr", serienbriefnr)
+            Dim cb As New SqlClient.SqlCommandBuilder(da)
             Dim ds As New DataSet
 
             Try
                 conn.ConnectionString = sConnectionString_edoka
                 conn.Open()
-                cmd.Fill(ds, "empf")
+                da.Fill(ds, "empf")
                 ' With no template row only a warning is logged, and the function still returns
                 ' True.
                 If ds.Tables(0).Rows.Count = 0 Then
@@ -488,7 +488,7 @@ Partial Module Main
             End Try
             cb = Nothing
             ds = Nothing
-            cmd = Nothing
+            da = Nothing
             conn.Close()
             conn = Nothing
             Return True
@@ -829,9 +829,9 @@ Partial Module Main
         outputDocument.Close()
 
         Dim conn As New SqlClient.SqlConnection
-        Dim cmd As New SqlClient.SqlDataAdapter("select * from edex_sb_druckjob where serienbriefnr=@serienbriefnr", conn)
-        cmd.SelectCommand.Parameters.AddWithValue("@serienbriefnr", serienbriefnr)
-        Dim cb As New SqlClient.SqlCommandBuilder(cmd)
+        Dim da As New SqlClient.SqlDataAdapter("select * from edex_sb_druckjob where serienbriefnr=@serienbriefnr", conn)
+        da.SelectCommand.Parameters.AddWithValue("@serienbriefnr", serienbriefnr)
+        Dim cb As New SqlClient.SqlCommandBuilder(da)
         Dim ds As New DataSet
         Dim fs As New FileStream(Filename, FileMode.Open, FileAccess.Read)
         Dim b1(fs.Length) As Byte
@@ -840,7 +840,7 @@ Partial Module Main
             fs.Close()
             conn.ConnectionString = sConnectionString_edoka
             conn.Open()
-            cmd.Fill(ds, "sbprintjob")
+            da.Fill(ds, "sbprintjob")
             'Datensatz hinzufügen
             Dim dr As DataRow = ds.Tables(0).NewRow()
             dr(1) = serienbriefnr
@@ -852,7 +852,7 @@ Partial Module Main
             dr(7) = druckjobid
             dr(8) = 1
             ds.Tables(0).Rows.Add(dr)
-            cmd.Update(ds, "sbprintjob")
+            da.Update(ds, "sbprintjob")
         Catch ex As Exception
             fs.Close()
             conn.Close()
@@ -861,7 +861,7 @@ Partial Module Main
         fs = Nothing
         cb = Nothing
         ds = Nothing
-        cmd = Nothing
+        da = Nothing
         conn.Close()
         conn = Nothing
         Return True

@@ -38,7 +38,7 @@ Public Class clsEmpfaengerdata
         Dim myException As Exception
         Dim fname As String
         Dim scoconn As SqlClient.SqlConnection
-        Dim sdaCustomers As SqlClient.SqlDataAdapter
+        Dim sdaEmpfaenger As SqlClient.SqlDataAdapter
         Dim cb As SqlClient.SqlCommandBuilder
         Dim ds As DataSet
         Dim myStream As System.IO.FileStream
@@ -51,8 +51,8 @@ Public Class clsEmpfaengerdata
             ' The XML goes through a file on disk because the stored value is the file's bytes.
             dsempfaenger.WriteXml(fname)
             scoconn = New SqlClient.SqlConnection
-            sdaCustomers = New SqlClient.SqlDataAdapter(("select * from edex_sb_empfaenger where serienbriefnr=" & Str(Serienbriefnr)), scoconn)
-            cb = New SqlClient.SqlCommandBuilder(sdaCustomers)
+            sdaEmpfaenger = New SqlClient.SqlDataAdapter(("select * from edex_sb_empfaenger where serienbriefnr=" & Str(Serienbriefnr)), scoconn)
+            cb = New SqlClient.SqlCommandBuilder(sdaEmpfaenger)
             ds = New DataSet
 
             myStream = New System.IO.FileStream(fname, IO.FileMode.Open, IO.FileAccess.Read)
@@ -65,7 +65,7 @@ Public Class clsEmpfaengerdata
                 myStream.Close()
                 scoconn.ConnectionString = sConnectionString_edoka
                 scoconn.Open()
-                sdaCustomers.Fill(ds, "empf")
+                sdaEmpfaenger.Fill(ds, "empf")
 
                 Dim newrow As DataRow
                 ' Columns are addressed by position: column 1 holds Serienbriefnr and column 2
@@ -75,11 +75,11 @@ Public Class clsEmpfaengerdata
                     newrow.Item(1) = Serienbriefnr
                     newrow.Item(2) = Data
                     ds.Tables(0).Rows.Add(newrow)
-                    sdaCustomers.Update(ds, "empf")
+                    sdaEmpfaenger.Update(ds, "empf")
                 Else
                     newrow = ds.Tables(0).Rows(0)
                     newrow.Item(2) = Data
-                    sdaCustomers.Update(ds, "empf")
+                    sdaEmpfaenger.Update(ds, "empf")
                 End If
             Catch myException
                 myStream.Close()
@@ -89,7 +89,7 @@ Public Class clsEmpfaengerdata
             myStream = Nothing
             cb = Nothing
             ds = Nothing
-            sdaCustomers = Nothing
+            sdaEmpfaenger = Nothing
             scoconn.Close()
             scoconn = Nothing
             Return True
@@ -273,31 +273,31 @@ Public Class clsEmpfaengerdata
     Private Function Fill_And_Get_Data(ByVal rowcount As Integer) As DataTable
 
         Dim rowix As Integer
-        Dim oraConnection As New SqlClient.SqlCommand
+        Dim cmd As New SqlClient.SqlCommand
         Dim dt As DataTable
         Dim da As SqlClient.SqlDataAdapter
 
 
-        oraConnection.CommandTimeout = Params.TimeOutKleinAuftraege
+        cmd.CommandTimeout = Params.TimeOutKleinAuftraege
         dt = New DataTable
-        da = New SqlClient.SqlDataAdapter(oraConnection)
+        da = New SqlClient.SqlDataAdapter(cmd)
 
-        oraConnection.CommandText = "dbo.sp_edex_sb_fill_sbdata"
-        oraConnection.CommandType = CommandType.StoredProcedure
-        oraConnection.Connection = conn_edoka.scoDBConnection
+        cmd.CommandText = "dbo.sp_edex_sb_fill_sbdata"
+        cmd.CommandType = CommandType.StoredProcedure
+        cmd.Connection = conn_edoka.scoDBConnection
 
         Try
 
-            oraConnection.Parameters.Add(New SqlClient.SqlParameter("@serienbriefnr", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Serienbriefnr))
-            oraConnection.Parameters.Add(New SqlClient.SqlParameter("@ROWCOUNT", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, rowcount))
-            oraConnection.Parameters.Add(New SqlClient.SqlParameter("@dokumentid", SqlDbType.Int, 4, ParameterDirection.Output, True, 10, 0, "", DataRowVersion.Proposed, 0))
-            oraConnection.Parameters.Add(New SqlClient.SqlParameter("@bedr", SqlDbType.Int, 4, ParameterDirection.Output, True, 10, 0, "", DataRowVersion.Proposed, 0))
+            cmd.Parameters.Add(New SqlClient.SqlParameter("@serienbriefnr", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Serienbriefnr))
+            cmd.Parameters.Add(New SqlClient.SqlParameter("@ROWCOUNT", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, rowcount))
+            cmd.Parameters.Add(New SqlClient.SqlParameter("@dokumentid", SqlDbType.Int, 4, ParameterDirection.Output, True, 10, 0, "", DataRowVersion.Proposed, 0))
+            cmd.Parameters.Add(New SqlClient.SqlParameter("@bedr", SqlDbType.Int, 4, ParameterDirection.Output, True, 10, 0, "", DataRowVersion.Proposed, 0))
 
             da.Fill(dt)
 
             ' Output parameters are only filled after the reader is closed, so they are read after
             ' Fill.
-            Dokid = oraConnection.Parameters("@dokumentid").Value()
+            Dokid = cmd.Parameters("@dokumentid").Value()
             ' Each row uses one id, or two when @bedr is 1. For a start of 100 with @bedr 1: row 0
             ' gets 100 and 101, and row 1 gets 102 and 103.
             For rowix = 0 To dt.Rows.Count - 1
@@ -305,7 +305,7 @@ Public Class clsEmpfaengerdata
                 dt.Rows(rowix).Item("Dokumentid") = Generate_Key(Dokid)
                 Dokid = Dokid + 1
 
-                If oraConnection.Parameters("@bedr").Value = 1 Then
+                If cmd.Parameters("@bedr").Value = 1 Then
                     dt.Rows(rowix).Item("dokumentidbdr") = Generate_Key(Dokid)
                     Dokid = Dokid + 1
                 End If
@@ -315,9 +315,9 @@ Public Class clsEmpfaengerdata
             Return dt
 
         Catch myException As Exception
-            Throw New Exception("sp_check_dokumentreaktivierung::" + oraConnection.CommandText + "::Error occured." + myException.Message, myException)
+            Throw New Exception("sp_check_dokumentreaktivierung::" + cmd.CommandText + "::Error occured." + myException.Message, myException)
         Finally
-            oraConnection.Dispose()
+            cmd.Dispose()
             da.Dispose()
         End Try
 
@@ -385,7 +385,7 @@ Public Class clsEmpfaengerdata
 
         Dim dta As DataTable
         Dim scoconn As SqlClient.SqlConnection
-        Dim sdaCustomers As SqlClient.SqlDataAdapter
+        Dim sdaEmpfaenger As SqlClient.SqlDataAdapter
         Dim cb As SqlClient.SqlCommandBuilder
 
         dta = New DataTable("EDKB09_" & Serienbriefnr.ToString)
@@ -396,12 +396,12 @@ Public Class clsEmpfaengerdata
         dta.Columns(0).ColumnName = "NRPAR00"
 
         scoconn = New SqlClient.SqlConnection
-        sdaCustomers = New SqlClient.SqlDataAdapter(("Select * from EDKB09_" & Serienbriefnr.ToString), scoconn)
-        cb = New SqlClient.SqlCommandBuilder(sdaCustomers)
+        sdaEmpfaenger = New SqlClient.SqlDataAdapter(("Select * from EDKB09_" & Serienbriefnr.ToString), scoconn)
+        cb = New SqlClient.SqlCommandBuilder(sdaEmpfaenger)
         scoconn.ConnectionString = sConnectionString_edoka
         scoconn.Open()
         Try
-            sdaCustomers.Update(dta)
+            sdaEmpfaenger.Update(dta)
         Finally
             scoconn.Close()
         End Try
@@ -418,7 +418,7 @@ Public Class clsEmpfaengerdata
         Dim myException As Exception
         Dim fname As String
         Dim scoconn As SqlClient.SqlConnection
-        Dim sdaCustomers As SqlClient.SqlDataAdapter
+        Dim sdaEmpfaenger As SqlClient.SqlDataAdapter
         Dim cb As SqlClient.SqlCommandBuilder
         Dim ds As DataSet
         Dim row As DataRow
@@ -444,15 +444,15 @@ Public Class clsEmpfaengerdata
             dsempfaenger.Tables.Clear()
 
             scoconn = New SqlClient.SqlConnection
-            sdaCustomers = New SqlClient.SqlDataAdapter(("select * from edex_sb_empfaenger where serienbriefnr=" & Str(Serienbriefnr)), scoconn)
-            cb = New SqlClient.SqlCommandBuilder(sdaCustomers)
+            sdaEmpfaenger = New SqlClient.SqlDataAdapter(("select * from edex_sb_empfaenger where serienbriefnr=" & Str(Serienbriefnr)), scoconn)
+            cb = New SqlClient.SqlCommandBuilder(sdaEmpfaenger)
             ds = New DataSet
 
             Try
 
                 scoconn.ConnectionString = sConnectionString_edoka
                 scoconn.Open()
-                sdaCustomers.Fill(ds, "empf")
+                sdaEmpfaenger.Fill(ds, "empf")
 
                 If ds.Tables(0).Rows.Count = 0 Then
                     MsgBox("Empfänger konnten nicht geladen werden.")
@@ -477,7 +477,7 @@ Public Class clsEmpfaengerdata
             End Try
             cb = Nothing
             ds = Nothing
-            sdaCustomers = Nothing
+            sdaEmpfaenger = Nothing
             scoconn.Close()
             scoconn = Nothing
 

@@ -48,7 +48,7 @@ Public Class clsImportData
 
     End Sub
 
-    Private Sub Write_Import_Files(ByRef dv As DataRow)
+    Private Sub Write_Import_Files(ByRef empfaenger As DataRow)
         'Prüfe ob der Dolument Typ NuR NATIVE ist 
         'Checkn ob dokumentId in erdafen vorhanden ist 
         'KoIere Datei dokumentId 
@@ -69,8 +69,8 @@ Public Class clsImportData
 
         ' Example: with Serienbriefnr 123 and Dokumentid "X", the path is Pfad_Serienbrief_Daten +
         ' "123\X.pdf".
-        path_serienbrief = Params.Pfad_Serienbrief_Daten + Serienbriefnr.ToString() + "\" + dv("Dokumentid") + ".pdf"
-        path_to_copy = Params.Pfad_EDKB08 + dv("Dokumentid") + ".pdf"
+        path_serienbrief = Params.Pfad_Serienbrief_Daten + Serienbriefnr.ToString() + "\" + empfaenger("Dokumentid") + ".pdf"
+        path_to_copy = Params.Pfad_EDKB08 + empfaenger("Dokumentid") + ".pdf"
 
         If IO.File.Exists(path_serienbrief) = True Then
             IO.File.Copy(path_serienbrief, path_to_copy, True)
@@ -88,24 +88,24 @@ Public Class clsImportData
             Catch
             End Try
             frow.Item("Funktion") = "ADD"
-            frow.Item("PARTNERNR") = dv("Partnernr")
+            frow.Item("PARTNERNR") = empfaenger("Partnernr")
             frow.Item("Dokumenttypnr") = sb.iDokumenttypnr.Value
-            frow.Item("dateiname") = dv("Dokumentid") + ".pdf"
+            frow.Item("dateiname") = empfaenger("Dokumentid") + ".pdf"
             frow.Item("Dateiformat") = "PDF"
             frow.Item("Archivdatum") = Now.ToString
-            frow.Item("Ersteller") = get_tgnummer(dv("Ersteller"))
+            frow.Item("Ersteller") = get_tgnummer(empfaenger("Ersteller"))
             frow.Item("HERKUNFTSAPPLIKATION") = "EDKB09"
-            frow.Item("Dokumentid") = dv("Dokumentid")
-            frow.Item("Dokumentidbdr") = dv("Dokumentidbdr")
+            frow.Item("Dokumentid") = empfaenger("Dokumentid")
+            frow.Item("Dokumentidbdr") = empfaenger("Dokumentidbdr")
 
             ' With the dossier flag set to 1, BLKunde is passed on. Otherwise BL customers are
             ' journaled for physical filing and the import gets "0".
             If sb.iBldossier.Value.ToString = "1" Then
-                frow.Item("BLKunde") = dv("BLKUNDE")
+                frow.Item("BLKunde") = empfaenger("BLKUNDE")
 
             Else
-                If dv("BLKunde") = "1" Then
-                    insert_sb_bl_physiche_ablage_journal(Serienbriefnr, sb.sBezeichnung.Value.ToString, get_tgnummer(CInt(dv("Ersteller"))), CInt(dv("Partnernr")), dv("DokumentID"))
+                If empfaenger("BLKunde") = "1" Then
+                    insert_sb_bl_physiche_ablage_journal(Serienbriefnr, sb.sBezeichnung.Value.ToString, get_tgnummer(CInt(empfaenger("Ersteller"))), CInt(empfaenger("Partnernr")), empfaenger("DokumentID"))
                 End If
                 frow.Item("BLKunde") = "0"
             End If
@@ -115,7 +115,7 @@ Public Class clsImportData
             frow.Item("DOKUMENTWERT2") = "Serienbriefnr;" + Serienbriefnr.ToString
             importdata.Tables(0).Rows.Add(frow)
             hasdata = True
-            dv("Dokument_Gedruckt") = "2"
+            empfaenger("Dokument_Gedruckt") = "2"
         End If
 
     End Sub
