@@ -82,50 +82,50 @@ Namespace edokadb
             ' Insert sends every column except the key. The procedure returns the new key through
             ' the @iserienbriefnr output, and the field's current value is not used as the number
             ' of the new row.
-            Dim mySELECTCommand As SqlCommand = New SqlClient.SqlCommand()
-            mySELECTCommand.CommandText = "dbo.[pr_edex_sb_serienbrief_Insert]"
-            mySELECTCommand.CommandType = CommandType.StoredProcedure
-            mySELECTCommand.Connection = m_scoMainConnection
+            Dim cmdToExecute As SqlCommand = New SqlClient.SqlCommand()
+            cmdToExecute.CommandText = "dbo.[pr_edex_sb_serienbrief_Insert]"
+            cmdToExecute.CommandType = CommandType.StoredProcedure
+            cmdToExecute.Connection = m_scoMainConnection
             Try
                 ' parameters
-                mySELECTCommand.Parameters.Add(New SqlParameter("@sbezeichnung", SqlDbType.VarChar, 255, ParameterDirection.Input, True, CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_sBezeichnung))
+                cmdToExecute.Parameters.Add(New SqlParameter("@sbezeichnung", SqlDbType.VarChar, 255, ParameterDirection.Input, True, 0, 0, "", DataRowVersion.Proposed, Me.m_sBezeichnung))
                 ' Parameters are bound by name, not by position, because the command is a stored
                 ' procedure. Each name must match a parameter of the procedure. Precision 10
                 ' covers the full Int32 range, and a Null field goes to the procedure as NULL.
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iverantwortlich", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iVerantwortlich))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@ipostzustellung", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iPostzustellung))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@dadokumentdatum", SqlDbType.DateTime, 8, ParameterDirection.Input, True, CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_daDokumentdatum))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@izustaendig", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iZustaendig))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iunterschriftlinks", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iUnterschriftlinks))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iunterschriftrechts", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iUnterschriftrechts))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iteam", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iTeam))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@daarchivdatum", SqlDbType.DateTime, 8, ParameterDirection.Input, True, CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_daArchivdatum))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@datermin", SqlDbType.DateTime, 8, ParameterDirection.Input, True, CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_daTermin))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iverantwortlich", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iVerantwortlich))
+                cmdToExecute.Parameters.Add(New SqlParameter("@ipostzustellung", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iPostzustellung))
+                cmdToExecute.Parameters.Add(New SqlParameter("@dadokumentdatum", SqlDbType.DateTime, 8, ParameterDirection.Input, True, 0, 0, "", DataRowVersion.Proposed, Me.m_daDokumentdatum))
+                cmdToExecute.Parameters.Add(New SqlParameter("@izustaendig", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iZustaendig))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iunterschriftlinks", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iUnterschriftlinks))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iunterschriftrechts", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iUnterschriftrechts))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iteam", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iTeam))
+                cmdToExecute.Parameters.Add(New SqlParameter("@daarchivdatum", SqlDbType.DateTime, 8, ParameterDirection.Input, True, 0, 0, "", DataRowVersion.Proposed, Me.m_daArchivdatum))
+                cmdToExecute.Parameters.Add(New SqlParameter("@datermin", SqlDbType.DateTime, 8, ParameterDirection.Input, True, 0, 0, "", DataRowVersion.Proposed, Me.m_daTermin))
                 ' Size 1024 here and 255 for @sbezeichnung above. SqlClient cuts a longer input
                 ' string to this many characters without raising an error, so a longer text is
                 ' stored shortened.
-                mySELECTCommand.Parameters.Add(New SqlParameter("@sbemerkung", SqlDbType.VarChar, 1024, ParameterDirection.Input, True, CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_sBemerkung))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@daerstellt_am", SqlDbType.DateTime, 8, ParameterDirection.Input, True, CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_daErstellt_am))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@damutiert_am", SqlDbType.DateTime, 8, ParameterDirection.Input, True, CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_daMutiert_am))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@imutierer", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iMutierer))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@baktiv", SqlDbType.Bit, 1, ParameterDirection.Input, True, CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_bAktiv))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@istatus", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iStatus))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@idokumenttypnr", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iDokumenttypnr))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iwindowwidth", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iWindowwidth))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iwindowheight", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iWindowheight))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@itreewidth", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iTreewidth))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@ifehlerhaft", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iFehlerhaft))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iinBearbeitung", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iInBearbeitung))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@ierstellt", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iErstellt))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@igedruckt", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iGedruckt))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@ibestaetigt", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iBestaetigt))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iausgeloest", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iAusgeloest))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@ibldossier", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iBldossier))
+                cmdToExecute.Parameters.Add(New SqlParameter("@sbemerkung", SqlDbType.VarChar, 1024, ParameterDirection.Input, True, 0, 0, "", DataRowVersion.Proposed, Me.m_sBemerkung))
+                cmdToExecute.Parameters.Add(New SqlParameter("@daerstellt_am", SqlDbType.DateTime, 8, ParameterDirection.Input, True, 0, 0, "", DataRowVersion.Proposed, Me.m_daErstellt_am))
+                cmdToExecute.Parameters.Add(New SqlParameter("@damutiert_am", SqlDbType.DateTime, 8, ParameterDirection.Input, True, 0, 0, "", DataRowVersion.Proposed, Me.m_daMutiert_am))
+                cmdToExecute.Parameters.Add(New SqlParameter("@imutierer", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iMutierer))
+                cmdToExecute.Parameters.Add(New SqlParameter("@baktiv", SqlDbType.Bit, 1, ParameterDirection.Input, True, 0, 0, "", DataRowVersion.Proposed, Me.m_bAktiv))
+                cmdToExecute.Parameters.Add(New SqlParameter("@istatus", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iStatus))
+                cmdToExecute.Parameters.Add(New SqlParameter("@idokumenttypnr", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iDokumenttypnr))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iwindowwidth", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iWindowwidth))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iwindowheight", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iWindowheight))
+                cmdToExecute.Parameters.Add(New SqlParameter("@itreewidth", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iTreewidth))
+                cmdToExecute.Parameters.Add(New SqlParameter("@ifehlerhaft", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iFehlerhaft))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iinBearbeitung", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iInBearbeitung))
+                cmdToExecute.Parameters.Add(New SqlParameter("@ierstellt", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iErstellt))
+                cmdToExecute.Parameters.Add(New SqlParameter("@igedruckt", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iGedruckt))
+                cmdToExecute.Parameters.Add(New SqlParameter("@ibestaetigt", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iBestaetigt))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iausgeloest", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iAusgeloest))
+                cmdToExecute.Parameters.Add(New SqlParameter("@ibldossier", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iBldossier))
                 ' output
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iserienbriefnr", SqlDbType.Int, 4, ParameterDirection.Output, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iSerienbriefnr))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iserienbriefnr", SqlDbType.Int, 4, ParameterDirection.Output, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iSerienbriefnr))
                 ' @iErrorCode is an output. The starting value taken from m_iErrorCode is replaced
                 ' by whatever the procedure returns.
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iErrorCode", SqlDbType.Int, 4, ParameterDirection.Output, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iErrorCode))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iErrorCode", SqlDbType.Int, 4, ParameterDirection.Output, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iErrorCode))
                 ' This method owns the connection only when m_bMainConnectionIsCreatedLocal is
                 ' True. It then opens the connection here and closes it in Finally. Otherwise the
                 ' connection belongs to m_cpMainConnectionProvider and is never opened here. It
@@ -137,7 +137,7 @@ Namespace edokadb
                     ' transaction, or SqlClient refuses to run it. With no pending transaction the
                     ' procedure runs outside any caller transaction.
                     If Me.m_cpMainConnectionProvider.bIsTransactionPending Then
-                        mySELECTCommand.Transaction = Me.m_cpMainConnectionProvider.stCurrentTransaction
+                        cmdToExecute.Transaction = Me.m_cpMainConnectionProvider.stCurrentTransaction
                     End If
                 End If
 
@@ -146,13 +146,13 @@ Namespace edokadb
                 ' may already hold whatever it returned, so do not rely on iSerienbriefnr after
                 ' Insert throws. If the procedure leaves the key output NULL, the CInt conversion
                 ' fails, and that failure also ends in the wrapped exception below.
-                mySELECTCommand.ExecuteNonQuery()
+                cmdToExecute.ExecuteNonQuery()
                 'update the primary key fields
                 'this field is a output-only field
-                Me.m_iSerienbriefnr = New SqlTypes.SqlInt32(CInt(CType(mySELECTCommand.Parameters("@iserienbriefnr").Value, SqlTypes.SqlInt32)))
+                Me.m_iSerienbriefnr = New SqlTypes.SqlInt32(CInt(CType(cmdToExecute.Parameters("@iserienbriefnr").Value, SqlTypes.SqlInt32)))
 
                 'update at least the return code-fields
-                Me.m_iErrorCode = New SqlTypes.SqlInt32(CInt(CType(mySELECTCommand.Parameters("@iErrorCode").Value, SqlTypes.SqlInt32)))
+                Me.m_iErrorCode = New SqlTypes.SqlInt32(CInt(CType(cmdToExecute.Parameters("@iErrorCode").Value, SqlTypes.SqlInt32)))
                 ' Only an error code of 0 counts as success. This Throw sits inside the Try, so
                 ' the Catch below wraps it. Callers get the "Insert::Error occured." message, with
                 ' this text in InnerException. The line above needs the procedure to set
@@ -177,7 +177,7 @@ Namespace edokadb
                     m_scoMainConnection.Close()
                 End If
                 ' Dispose runs on both the success and the error path, because it sits in Finally.
-                mySELECTCommand.Dispose()
+                cmdToExecute.Dispose()
             End Try
         End Function
 
@@ -191,59 +191,59 @@ Namespace edokadb
             ' change single properties of a stored row, load it first with SelectOne so the other
             ' fields hold its current values. The fields are not refreshed from the database after
             ' the call.
-            Dim mySELECTCommand As SqlCommand = New SqlCommand
-            mySELECTCommand.CommandText = "dbo.[pr_edex_sb_serienbrief_Update]"
-            mySELECTCommand.CommandType = CommandType.StoredProcedure
-            mySELECTCommand.Connection = m_scoMainConnection
+            Dim cmdToExecute As SqlCommand = New SqlCommand
+            cmdToExecute.CommandText = "dbo.[pr_edex_sb_serienbrief_Update]"
+            cmdToExecute.CommandType = CommandType.StoredProcedure
+            cmdToExecute.Connection = m_scoMainConnection
             ' m_iSerienbriefnr must hold the number of the row to change. The field starts Null,
             ' and the iSerienbriefnr setter refuses Null, so a usable key comes only from that
             ' setter, from Insert or from SelectOne. A Null key is still sent as NULL if none of
             ' these ran.
             Try
                 ' parameters
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iserienbriefnr", SqlDbType.Int, 4, ParameterDirection.Input, False, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iSerienbriefnr))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iserienbriefnr", SqlDbType.Int, 4, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Proposed, Me.m_iSerienbriefnr))
                 ' Size 255 caps the text sent for bezeichnung, and 1024 caps bemerkung further
                 ' down. Longer values are cut, not rejected.
-                mySELECTCommand.Parameters.Add(New SqlParameter("@sbezeichnung", SqlDbType.VarChar, 255, ParameterDirection.Input, True, CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_sBezeichnung))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iverantwortlich", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iVerantwortlich))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@ipostzustellung", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iPostzustellung))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@dadokumentdatum", SqlDbType.DateTime, 8, ParameterDirection.Input, True, CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_daDokumentdatum))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@izustaendig", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iZustaendig))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iunterschriftlinks", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iUnterschriftlinks))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iunterschriftrechts", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iUnterschriftrechts))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iteam", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iTeam))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@daarchivdatum", SqlDbType.DateTime, 8, ParameterDirection.Input, True, CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_daArchivdatum))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@datermin", SqlDbType.DateTime, 8, ParameterDirection.Input, True, CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_daTermin))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@sbemerkung", SqlDbType.VarChar, 1024, ParameterDirection.Input, True, CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_sBemerkung))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@daerstellt_am", SqlDbType.DateTime, 8, ParameterDirection.Input, True, CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_daErstellt_am))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@damutiert_am", SqlDbType.DateTime, 8, ParameterDirection.Input, True, CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_daMutiert_am))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@imutierer", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iMutierer))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@baktiv", SqlDbType.Bit, 1, ParameterDirection.Input, True, CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_bAktiv))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@istatus", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iStatus))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@idokumenttypnr", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iDokumenttypnr))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iwindowwidth", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iWindowwidth))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iwindowheight", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iWindowheight))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@itreewidth", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iTreewidth))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@ifehlerhaft", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iFehlerhaft))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iinBearbeitung", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iInBearbeitung))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@ierstellt", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iErstellt))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@igedruckt", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iGedruckt))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@ibestaetigt", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iBestaetigt))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iausgeloest", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iAusgeloest))
-                mySELECTCommand.Parameters.Add(New SqlParameter("@ibldossier", SqlDbType.Int, 4, ParameterDirection.Input, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iBldossier))
+                cmdToExecute.Parameters.Add(New SqlParameter("@sbezeichnung", SqlDbType.VarChar, 255, ParameterDirection.Input, True, 0, 0, "", DataRowVersion.Proposed, Me.m_sBezeichnung))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iverantwortlich", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iVerantwortlich))
+                cmdToExecute.Parameters.Add(New SqlParameter("@ipostzustellung", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iPostzustellung))
+                cmdToExecute.Parameters.Add(New SqlParameter("@dadokumentdatum", SqlDbType.DateTime, 8, ParameterDirection.Input, True, 0, 0, "", DataRowVersion.Proposed, Me.m_daDokumentdatum))
+                cmdToExecute.Parameters.Add(New SqlParameter("@izustaendig", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iZustaendig))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iunterschriftlinks", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iUnterschriftlinks))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iunterschriftrechts", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iUnterschriftrechts))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iteam", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iTeam))
+                cmdToExecute.Parameters.Add(New SqlParameter("@daarchivdatum", SqlDbType.DateTime, 8, ParameterDirection.Input, True, 0, 0, "", DataRowVersion.Proposed, Me.m_daArchivdatum))
+                cmdToExecute.Parameters.Add(New SqlParameter("@datermin", SqlDbType.DateTime, 8, ParameterDirection.Input, True, 0, 0, "", DataRowVersion.Proposed, Me.m_daTermin))
+                cmdToExecute.Parameters.Add(New SqlParameter("@sbemerkung", SqlDbType.VarChar, 1024, ParameterDirection.Input, True, 0, 0, "", DataRowVersion.Proposed, Me.m_sBemerkung))
+                cmdToExecute.Parameters.Add(New SqlParameter("@daerstellt_am", SqlDbType.DateTime, 8, ParameterDirection.Input, True, 0, 0, "", DataRowVersion.Proposed, Me.m_daErstellt_am))
+                cmdToExecute.Parameters.Add(New SqlParameter("@damutiert_am", SqlDbType.DateTime, 8, ParameterDirection.Input, True, 0, 0, "", DataRowVersion.Proposed, Me.m_daMutiert_am))
+                cmdToExecute.Parameters.Add(New SqlParameter("@imutierer", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iMutierer))
+                cmdToExecute.Parameters.Add(New SqlParameter("@baktiv", SqlDbType.Bit, 1, ParameterDirection.Input, True, 0, 0, "", DataRowVersion.Proposed, Me.m_bAktiv))
+                cmdToExecute.Parameters.Add(New SqlParameter("@istatus", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iStatus))
+                cmdToExecute.Parameters.Add(New SqlParameter("@idokumenttypnr", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iDokumenttypnr))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iwindowwidth", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iWindowwidth))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iwindowheight", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iWindowheight))
+                cmdToExecute.Parameters.Add(New SqlParameter("@itreewidth", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iTreewidth))
+                cmdToExecute.Parameters.Add(New SqlParameter("@ifehlerhaft", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iFehlerhaft))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iinBearbeitung", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iInBearbeitung))
+                cmdToExecute.Parameters.Add(New SqlParameter("@ierstellt", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iErstellt))
+                cmdToExecute.Parameters.Add(New SqlParameter("@igedruckt", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iGedruckt))
+                cmdToExecute.Parameters.Add(New SqlParameter("@ibestaetigt", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iBestaetigt))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iausgeloest", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iAusgeloest))
+                cmdToExecute.Parameters.Add(New SqlParameter("@ibldossier", SqlDbType.Int, 4, ParameterDirection.Input, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iBldossier))
                 ' output
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iErrorCode", SqlDbType.Int, 4, ParameterDirection.Output, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iErrorCode))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iErrorCode", SqlDbType.Int, 4, ParameterDirection.Output, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iErrorCode))
                 If Me.m_bMainConnectionIsCreatedLocal Then
                     m_scoMainConnection.Open()
                 Else
                     If Me.m_cpMainConnectionProvider.bIsTransactionPending Then
-                        mySELECTCommand.Transaction = Me.m_cpMainConnectionProvider.stCurrentTransaction
+                        cmdToExecute.Transaction = Me.m_cpMainConnectionProvider.stCurrentTransaction
                     End If
                 End If
 
-                mySELECTCommand.ExecuteNonQuery()
+                cmdToExecute.ExecuteNonQuery()
                 'update at least the return code-fields
-                Me.m_iErrorCode = New SqlTypes.SqlInt32(CInt(CType(mySELECTCommand.Parameters("@iErrorCode").Value, SqlTypes.SqlInt32)))
+                Me.m_iErrorCode = New SqlTypes.SqlInt32(CInt(CType(cmdToExecute.Parameters("@iErrorCode").Value, SqlTypes.SqlInt32)))
                 ' The same rule as in Insert applies: only 0 passes. The Throw is caught and
                 ' wrapped by the Catch below, with this text kept as InnerException.
                 If Not Me.m_iErrorCode.Equals(New SqlInt32(0)) Then
@@ -264,7 +264,7 @@ Namespace edokadb
                     ' provider connection is left open.
                     m_scoMainConnection.Close()
                 End If
-                mySELECTCommand.Dispose()
+                cmdToExecute.Dispose()
             End Try
         End Function
 
@@ -276,26 +276,26 @@ Namespace edokadb
         Public Overrides Function Delete() As Boolean
             ' Only the key is sent. After a successful delete this instance still holds the
             ' deleted row's values, because nothing here clears the fields.
-            Dim mySELECTCommand As SqlCommand = New SqlCommand
-            mySELECTCommand.CommandText = "dbo.[pr_edex_sb_serienbrief_Delete]"
-            mySELECTCommand.CommandType = CommandType.StoredProcedure
-            mySELECTCommand.Connection = m_scoMainConnection
+            Dim cmdToExecute As SqlCommand = New SqlCommand
+            cmdToExecute.CommandText = "dbo.[pr_edex_sb_serienbrief_Delete]"
+            cmdToExecute.CommandType = CommandType.StoredProcedure
+            cmdToExecute.Connection = m_scoMainConnection
             Try
                 ' parameters
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iserienbriefnr", SqlDbType.Int, 4, ParameterDirection.Input, False, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iSerienbriefnr))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iserienbriefnr", SqlDbType.Int, 4, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Proposed, Me.m_iSerienbriefnr))
                 ' output
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iErrorCode", SqlDbType.Int, 4, ParameterDirection.Output, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iErrorCode))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iErrorCode", SqlDbType.Int, 4, ParameterDirection.Output, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iErrorCode))
                 If Me.m_bMainConnectionIsCreatedLocal Then
                     m_scoMainConnection.Open()
                 Else
                     If Me.m_cpMainConnectionProvider.bIsTransactionPending Then
-                        mySELECTCommand.Transaction = Me.m_cpMainConnectionProvider.stCurrentTransaction
+                        cmdToExecute.Transaction = Me.m_cpMainConnectionProvider.stCurrentTransaction
                     End If
                 End If
 
-                mySELECTCommand.ExecuteNonQuery()
+                cmdToExecute.ExecuteNonQuery()
                 'update at least the return code-fields
-                Me.m_iErrorCode = New SqlTypes.SqlInt32(CInt(CType(mySELECTCommand.Parameters("@iErrorCode").Value, SqlTypes.SqlInt32)))
+                Me.m_iErrorCode = New SqlTypes.SqlInt32(CInt(CType(cmdToExecute.Parameters("@iErrorCode").Value, SqlTypes.SqlInt32)))
                 ' Only 0 passes. A nonzero code is wrapped by the Catch below like any other
                 ' failure.
                 If Not Me.m_iErrorCode.Equals(New SqlInt32(0)) Then
@@ -316,7 +316,7 @@ Namespace edokadb
                     ' provider connection is left open.
                     m_scoMainConnection.Close()
                 End If
-                mySELECTCommand.Dispose()
+                cmdToExecute.Dispose()
             End Try
         End Function
 
@@ -326,27 +326,27 @@ Namespace edokadb
         '     Created at        : 22.04.2005 00:00:00
         ' ---------------------------------------------------------------------------
         Public Overrides Function SelectOne() As DataTable
-            Dim mySELECTCommand As SqlCommand = New SqlCommand
-            mySELECTCommand.CommandText = "dbo.[pr_edex_sb_serienbrief_SelectOne]"
-            mySELECTCommand.CommandType = CommandType.StoredProcedure
+            Dim cmdToExecute As SqlCommand = New SqlCommand
+            cmdToExecute.CommandText = "dbo.[pr_edex_sb_serienbrief_SelectOne]"
+            cmdToExecute.CommandType = CommandType.StoredProcedure
             ' The table name only labels the returned DataTable. The rows and columns come from
             ' the procedure's result.
             Dim oResultTable As DataTable = New DataTable("edex_sb_serienbrief")
             ' The adapter wraps this same command object. The parameters and the transaction
             ' assigned below therefore apply to the Fill.
-            Dim oResultAdapter As SqlDataAdapter = New SqlDataAdapter(mySELECTCommand)
+            Dim oResultAdapter As SqlDataAdapter = New SqlDataAdapter(cmdToExecute)
             ' connect
-            mySELECTCommand.Connection = m_scoMainConnection
+            cmdToExecute.Connection = m_scoMainConnection
             Try
                 ' parameters
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iserienbriefnr", SqlDbType.Int, 4, ParameterDirection.Input, False, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iSerienbriefnr))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iserienbriefnr", SqlDbType.Int, 4, ParameterDirection.Input, False, 10, 0, "", DataRowVersion.Proposed, Me.m_iSerienbriefnr))
                 ' output
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iErrorCode", SqlDbType.Int, 4, ParameterDirection.Output, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iErrorCode))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iErrorCode", SqlDbType.Int, 4, ParameterDirection.Output, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iErrorCode))
                 If Me.m_bMainConnectionIsCreatedLocal Then
                     m_scoMainConnection.Open()
                 Else
                     If Me.m_cpMainConnectionProvider.bIsTransactionPending Then
-                        mySELECTCommand.Transaction = Me.m_cpMainConnectionProvider.stCurrentTransaction
+                        cmdToExecute.Transaction = Me.m_cpMainConnectionProvider.stCurrentTransaction
                     End If
                 End If
 
@@ -357,7 +357,7 @@ Namespace edokadb
                 ' so @iErrorCode is read after it.
                 oResultAdapter.Fill(oResultTable)
                 'update at least the return code-fields
-                Me.m_iErrorCode = New SqlTypes.SqlInt32(CInt(CType(mySELECTCommand.Parameters("@iErrorCode").Value, SqlTypes.SqlInt32)))
+                Me.m_iErrorCode = New SqlTypes.SqlInt32(CInt(CType(cmdToExecute.Parameters("@iErrorCode").Value, SqlTypes.SqlInt32)))
                 ' Only 0 passes. The error code is checked before any field is overwritten, so a
                 ' reported failure leaves the fields unchanged.
                 If Not Me.m_iErrorCode.Equals(New SqlInt32(0)) Then
@@ -523,7 +523,7 @@ Namespace edokadb
                 If Me.m_bMainConnectionIsCreatedLocal Then
                     m_scoMainConnection.Close()
                 End If
-                mySELECTCommand.Dispose()
+                cmdToExecute.Dispose()
                 ' The adapter is disposed in Finally, like the command, whether Fill succeeded or
                 ' not.
                 oResultAdapter.Dispose()
@@ -538,22 +538,22 @@ Namespace edokadb
         '     Created at        : 22.04.2005 00:00:00
         ' ---------------------------------------------------------------------------
         Public Overrides Function SelectAll() As DataTable
-            Dim mySELECTCommand As SqlCommand = New SqlCommand
-            mySELECTCommand.CommandText = "dbo.[pr_edex_sb_serienbrief_SelectAll]"
-            mySELECTCommand.CommandType = CommandType.StoredProcedure
+            Dim cmdToExecute As SqlCommand = New SqlCommand
+            cmdToExecute.CommandText = "dbo.[pr_edex_sb_serienbrief_SelectAll]"
+            cmdToExecute.CommandType = CommandType.StoredProcedure
             Dim oResultTable As DataTable = New DataTable("edex_sb_serienbrief")
-            Dim oResultAdapter As SqlDataAdapter = New SqlDataAdapter(mySELECTCommand)
+            Dim oResultAdapter As SqlDataAdapter = New SqlDataAdapter(cmdToExecute)
             ' connect
-            mySELECTCommand.Connection = m_scoMainConnection
+            cmdToExecute.Connection = m_scoMainConnection
             Try
                 ' parameters
                 ' output
-                mySELECTCommand.Parameters.Add(New SqlParameter("@iErrorCode", SqlDbType.Int, 4, ParameterDirection.Output, True, CType(10, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.m_iErrorCode))
+                cmdToExecute.Parameters.Add(New SqlParameter("@iErrorCode", SqlDbType.Int, 4, ParameterDirection.Output, True, 10, 0, "", DataRowVersion.Proposed, Me.m_iErrorCode))
                 If Me.m_bMainConnectionIsCreatedLocal Then
                     m_scoMainConnection.Open()
                 Else
                     If Me.m_cpMainConnectionProvider.bIsTransactionPending Then
-                        mySELECTCommand.Transaction = Me.m_cpMainConnectionProvider.stCurrentTransaction
+                        cmdToExecute.Transaction = Me.m_cpMainConnectionProvider.stCurrentTransaction
                     End If
                 End If
 
@@ -561,7 +561,7 @@ Namespace edokadb
                 ' m_iErrorCode.
                 oResultAdapter.Fill(oResultTable)
                 'update at least the return code-fields
-                Me.m_iErrorCode = New SqlTypes.SqlInt32(CInt(CType(mySELECTCommand.Parameters("@iErrorCode").Value, SqlTypes.SqlInt32)))
+                Me.m_iErrorCode = New SqlTypes.SqlInt32(CInt(CType(cmdToExecute.Parameters("@iErrorCode").Value, SqlTypes.SqlInt32)))
                 ' Only 0 passes. A nonzero code is wrapped by the Catch below, and the partly
                 ' filled table is not returned.
                 If Not Me.m_iErrorCode.Equals(New SqlInt32(0)) Then
@@ -579,7 +579,7 @@ Namespace edokadb
                 If Me.m_bMainConnectionIsCreatedLocal Then
                     m_scoMainConnection.Close()
                 End If
-                mySELECTCommand.Dispose()
+                cmdToExecute.Dispose()
                 oResultAdapter.Dispose()
             End Try
         End Function
