@@ -186,12 +186,12 @@ Partial Module Main
         End Try
     End Function
 
-    Public Function Set_Status(ByVal statusnr As String)
+    Public Sub Set_Status(ByVal statusnr As String)
         ' OpenMode.Output replaces the whole file content.
         FileOpen(2, params.Pfad_Serienbrief_Daten & "RunStatus.txt", OpenMode.Output)
         WriteLine(2, statusnr)
         FileClose(2)
-    End Function
+    End Sub
 
     <STAThread()> _
     Sub main()

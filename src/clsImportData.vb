@@ -255,7 +255,7 @@ Public Class clsLog
         conn_journale.CloseConnection(True)
     End Sub
 
-#Region "Eumeration InfoTyp"
+#Region "Enumeration InfoTyp"
     Enum Enum_InfoTyp
         Keine = 0
         Information = 1
