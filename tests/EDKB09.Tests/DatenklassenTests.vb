@@ -1,4 +1,3 @@
-Imports System.Data.SqlTypes
 Imports EDKB09.edokadb
 
 ''' <summary>
@@ -44,10 +43,10 @@ Public Class DatenklassenTests
         Dim gelesen As New clsApplikation
         gelesen.cpMainConnectionProvider = provider
         gelesen.iApplikationsnr = 1
-        Dim zeile As DataTable = gelesen.SelectOne()
+        Dim tabelle As DataTable = gelesen.SelectOne()
         Assert.Equal("Code25", gelesen.sBarcode_font.Value)
         Assert.Equal(14, gelesen.iBcfont_groesse.Value)
-        Assert.Equal(14, CInt(zeile.Rows(0)("bcfont_groesse")))
+        Assert.Equal(14, CInt(tabelle.Rows(0)("bcfont_groesse")))
         Assert.Equal(1, gelesen.SelectAll().Rows.Count)
         provider.OpenConnection()
         gelesen.Delete()

@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 
 ''' <summary>
 ''' Runs EDKB09.exe as a process in a folder of its own, beside it its own parameters.cfg and
-''' connection.cfg, against databases of its own on the SQL Server stand-in that .ci/run starts
+''' connection.cfg, against databases of its own on the SQL Server stand-in that test.sh starts
 ''' (port from EDKB09_SQL_PORT, else 14330).
 ''' </summary>
 Public Class Lauf
