@@ -52,7 +52,7 @@ Namespace Distiller
                         Dim prev As String = Nothing
                         If Not seen.TryGetValue(f, prev) OrElse prev <> stamp Then Continue For
                         If Not older.TryGetValue(f, prev) OrElse prev <> stamp Then Continue For
-                        Convert(f, pdfFolder)
+                        ConvertToPdf(f, pdfFolder)
                     Next
                 Catch ex As Exception
                     Console.Error.WriteLine("distiller: " & ex.Message)
@@ -72,7 +72,7 @@ Namespace Distiller
             Return p
         End Function
 
-        Private Sub Convert(psFile As String, pdfFolder As String)
+        Private Sub ConvertToPdf(psFile As String, pdfFolder As String)
             Dim name As String = Path.GetFileNameWithoutExtension(psFile)
             Dim pdfFile As String = pdfFolder & "/" & name & ".pdf"
             Dim tmpFile As String = pdfFolder & "/" & name & ".pdf.part"

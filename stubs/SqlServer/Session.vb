@@ -158,7 +158,7 @@ Public Class Session
     End Sub
 
     ''' <summary>SQLite's message without Mono.Data.Sqlite's "SQLite error" line.</summary>
-    Private Shared Function Msg(ex As Exception) As String
+    Private Shared Function ErrorText(ex As Exception) As String
         Return Regex.Replace(ex.Message, "^SQLite error\s*", "").Trim()
     End Function
 
@@ -183,7 +183,7 @@ Public Class Session
             Dim c = text(k)
             k += 1
             If close = ChrW(0) AndAlso c = "-"c AndAlso k < text.Length AndAlso text(k) = "-"c Then ' comment to end of line
-                While k < text.Length AndAlso text(k) <> vbLf(0)
+                While k < text.Length AndAlso text(k) <> ControlChars.Lf
                     k += 1
                 End While
                 Continue While
@@ -232,7 +232,7 @@ Public Class Session
             Try
                 Exec(st, pars, inProc)
             Catch ex As Exception
-                WriteError(If(TypeOf ex Is SqlErr, CType(ex, SqlErr).Number, 50000), Msg(ex))
+                WriteError(If(TypeOf ex Is SqlErr, CType(ex, SqlErr).Number, 50000), ErrorText(ex))
                 WriteDone(tok, 2, 0, 0)
                 failed = True
             End Try
@@ -414,7 +414,7 @@ Public Class Session
                 Procedures.Run(Me, n, ps, outs)
             End If
         Catch ex As Exception
-            WriteError(If(TypeOf ex Is SqlErr, CType(ex, SqlErr).Number, 50000), Msg(ex))
+            WriteError(If(TypeOf ex Is SqlErr, CType(ex, SqlErr).Number, 50000), ErrorText(ex))
             ok = False
         End Try
         If ok Then

@@ -5,7 +5,7 @@ Imports System.Collections.Generic
 
 Namespace Microsoft.Office.Interop.Word
     Public Class Application
-        Private ReadOnly _docs As New List(Of Document)
+        Private ReadOnly _openDocuments As New List(Of Document)
         Private _active As Document
         Private ReadOnly _documents As Documents
         Private ReadOnly _selection As Selection
@@ -47,20 +47,20 @@ Namespace Microsoft.Office.Interop.Word
 
         ''' <summary>Closes every open document without saving.</summary>
         Public Sub Quit(Optional SaveChanges As Object = Nothing)
-            For Each d In _docs.ToArray()
+            For Each d In _openDocuments.ToArray()
                 d.Close()
             Next
         End Sub
 
         Friend Sub Opened(doc As Document)
-            _docs.Add(doc)
+            _openDocuments.Add(doc)
             _active = doc
             _window.View.ResetTo(WdSeekView.wdSeekMainDocument)
             _selection.Reset()
         End Sub
 
         Friend Sub Closed(doc As Document)
-            _docs.Remove(doc)
+            _openDocuments.Remove(doc)
             If _active Is doc Then
                 _active = Nothing
                 _selection.Reset()
@@ -187,12 +187,6 @@ Namespace Microsoft.Office.Interop.Word
         Friend Sub New(app As Application)
             _app = app
         End Sub
-
-        Friend ReadOnly Property Page As Integer
-            Get
-                Return _page
-            End Get
-        End Property
 
         Friend Sub Reset()
             _page = 1 : _start = 0 : _end = 0 : _shape = Nothing

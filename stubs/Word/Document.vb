@@ -138,11 +138,9 @@ Namespace Microsoft.Office.Interop.Word
     End Class
 
     Public Class Bookmarks
-        Private ReadOnly _doc As Document
         Private ReadOnly _items As New Dictionary(Of String, Bookmark)(StringComparer.OrdinalIgnoreCase)
 
         Friend Sub New(doc As Document, marks As Dictionary(Of String, Integer()))
-            _doc = doc
             For Each kv In marks
                 _items(kv.Key) = New Bookmark(doc, kv.Value(0), kv.Value(1))
             Next

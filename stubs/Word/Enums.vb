@@ -52,13 +52,13 @@ Namespace Microsoft.Office.Core
 
     ''' <summary>One entry of Document.BuiltInDocumentProperties; Value is computed when asked.</summary>
     Public Class DocumentProperty
-        Private ReadOnly _value As Func(Of Object)
-        Friend Sub New(value As Func(Of Object))
-            _value = value
+        Private ReadOnly _getValue As Func(Of Object)
+        Friend Sub New(getValue As Func(Of Object))
+            _getValue = getValue
         End Sub
         Public ReadOnly Property Value As Object
             Get
-                Return _value()
+                Return _getValue()
             End Get
         End Property
     End Class

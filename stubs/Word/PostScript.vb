@@ -61,9 +61,9 @@ Namespace Microsoft.Office.Interop.Word
             Next
             ps.AppendLine("%!PS-Adobe-3.0")
             ps.AppendLine("%%Pages: " & pages)
-            ps.AppendLine("%%BoundingBox: 0 0 595 842")
+            ps.AppendLine("%%BoundingBox: 0 0 " & N(PageW) & " " & N(PageH))
             ps.AppendLine("%%EndComments")
-            ps.AppendLine("<< /PageSize [595 842] >> setpagedevice")
+            ps.AppendLine("<< /PageSize [" & N(PageW) & " " & N(PageH) & "] >> setpagedevice")
             ps.AppendLine("/RE { findfont dup length dict begin { 1 index /FID ne { def } { pop pop } ifelse } forall")
             ' ISOLatin1Encoding puts /minus at 45; /hyphen keeps "-" a hyphen in the PDF text.
             ps.AppendLine("  /Encoding ISOLatin1Encoding 256 array copy dup 45 /hyphen put def currentdict end definefont pop } bind def")

@@ -84,7 +84,7 @@ Namespace Microsoft.Office.Interop.Word
                             If i < s.Length AndAlso s(i) = " "c Then i += 1
                             If groupStart Then StartGroup(word, star, stack.Peek().Dest)
                             groupStart = False
-                            i = ControlWord(word, param, s, i)
+                            i = ControlWord(word, param, i)
                         Else
                             i += 1
                             If n <> "*"c Then groupStart = False
@@ -135,7 +135,7 @@ Namespace Microsoft.Office.Interop.Word
             End If
         End Sub
 
-        Private Function ControlWord(word As String, param As Integer, s As String, i As Integer) As Integer
+        Private Function ControlWord(word As String, param As Integer, i As Integer) As Integer
             Select Case word
                 Case "par", "row" : Emit(ChrW(13))
                 Case "page", "sect" : Emit(ChrW(12))
