@@ -212,8 +212,7 @@ Partial Module Main
             applikationsdaten.iApplikationsnr = New SqlInt32(1)
             Globals.Applikationsdaten = applikationsdaten.SelectOne
             'Serienbriefnr
-            Dim ds As New DataTable
-            ds = get_serienbriefe()
+            Dim ds As DataTable = get_serienbriefe()
             For i As Integer = 0 To ds.Rows.Count - 1
                 Try
                     ' serienbriefnr is module-wide and read by every later step, so it must be set

@@ -138,7 +138,6 @@ Public Class clsEmpfaengerdata
         Dim xname As String
         Dim pk() As DataColumn
         Dim dc As DataColumn
-        Dim selection() As DataRow
         Dim selview As DataView
         Dim myrow As DataRowView
         Dim hasmehrO As Boolean
@@ -176,7 +175,6 @@ Public Class clsEmpfaengerdata
             ' Only rows with Status '1' are used, ordered by Partnernr, Name and Vorname.
             selview = New DataView(dsempfaenger.Tables(0), "Status='1'", _
                                     "Partnernr, Name, Vorname", DataViewRowState.CurrentRows)
-            selection = dsempfaenger.Tables(0).Select("Status='1'")
 
                 For Each myrow In selview
                     dt.ImportRow(myrow.Row)
@@ -387,8 +385,6 @@ Public Class clsEmpfaengerdata
         Dim scoconn As SqlClient.SqlConnection
         Dim sdaEmpfaenger As SqlClient.SqlDataAdapter
         Dim cb As SqlClient.SqlCommandBuilder
-
-        dta = New DataTable("EDKB09_" & Serienbriefnr.ToString)
 
         dta = dt.Copy
 
